@@ -492,6 +492,10 @@ Public Class Config
         TLS1_1 = 2
         TLS1_2 = 4
         TLS1_3 = 8
+        TLSv1_0 = TLS1_0
+        TLSv1_1 = TLS1_1
+        TLSv1_2 = TLS1_2
+        TLSv1_3 = TLS1_3
     End Enum
 
     Public Property TLSVersions As Integer
@@ -522,13 +526,13 @@ Public Class Config
     ''' Returns an IFTPClient object that reflects the configured FTP options (FTPS/SFTP)
     ''' </summary>
     Public Function GetFTPClient() As IFTPClient
-        ' FTPS is checked first, so it wins when both flags are set. With neither set the result
-        ' is Nothing, and callers must handle that.
+        ' FTPS is checked first, so it wins when both flags are set. With neither set,
+        ' FluentFTPWrapper serves plain FTP.
         If UseFTPS Then
             Return New FluentFTPWrapper(Me)
         ElseIf UseSFTP Then
             Return New SSHNetWrapper(Me)
         End If
-        Return Nothing
+        Return New FluentFTPWrapper(Me)
     End Function
 End Class

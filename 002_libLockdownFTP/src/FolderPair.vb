@@ -1,5 +1,6 @@
 Imports log4net
 Imports System.IO
+Imports EnterpriseDT.Net.Ftp
 
 Public Class FolderPair
     Public Enum FTPServerValidationType
@@ -64,6 +65,49 @@ Public Class FolderPair
     End Property
 
     Private Log As ILog = log4net.LogManager.GetLogger("FolderPair")
+
+    ''' <summary>
+    ''' When set, gets a line for each synchronization of this pair.
+    ''' </summary>
+    Public Property Logger As EnterpriseDT.Util.Debug.Logger
+
+    ''' <summary>
+    ''' Synchronizes this pair over plain FTP.
+    ''' </summary>
+    Public Sub SynchronizeFiles(Address As String, Login As String, Password As String)
+        SynchronizeFilesEDT(Address, Login, Password, FileTransferProtocol.FTP, FTPModes.Passive, FTPServerValidationType.Automatic, "", "", 0)
+    End Sub
+
+    ''' <summary>
+    ''' Writes these values and this one pair to a separate config file, runs LockdownFTPProcessor
+    ''' on it and deletes it. The values are written as the config window writes them.
+    ''' </summary>
+    Public Sub SynchronizeFilesEDT(Address As String, Login As String, Password As String, Protocol As FileTransferProtocol, Mode As FTPModes, Validation As FTPServerValidationType, TemporaryExtension As String, SSHCertificate As String, OverridePort As Integer)
+        Logger?.Info($"Synchronizing {SyncMethod} {LocalFolder} with {RemoteFolder} over {Protocol}")
+
+        Dim PairConfigPath As String = Path.Combine(Path.GetTempPath(), $"LockdownFTP-{Guid.NewGuid()}.xml")
+        Try
+            Dim PairConfig As New Config(PairConfigPath) With {
+                .FTPAddress = Address,
+                .FTPLogin = Login,
+                .FTPPassword = Password,
+                .UseFTPS = Protocol = FileTransferProtocol.FTPSExplicit OrElse Protocol = FileTransferProtocol.FTPSImplicit,
+                .UseFTPSImplicit = Protocol = FileTransferProtocol.FTPSImplicit,
+                .UseSFTP = Protocol = FileTransferProtocol.SFTP,
+                .FTPMode = Mode.ToString(),
+                .FTPServerValidationType = If(Validation = FTPServerValidationType.AutomaticNoNameCheck, "Automatic No Name Check", Validation.ToString()),
+                .TemporaryExtension = TemporaryExtension,
+                .SSHCertificate = SSHCertificate,
+                .FTPOverridePort = OverridePort
+            }
+            PairConfig.SaveFolderPairs(New List(Of FolderPair) From {Me})
+            PairConfig.Save()
+
+            Call New LockdownFTPProcessor(PairConfigPath).Start()
+        Finally
+            File.Delete(PairConfigPath)
+        End Try
+    End Sub
 
     Public Function ValidateFileToUpload(File As FileInfo) As Boolean
         Dim bReturn As Boolean = True
