@@ -128,7 +128,7 @@ Public Class LockdownFTP
                                         ftpServerValidation = FolderPair.FTPServerValidationType.AutomaticNoNameCheck
                                     ' Any unrecognized value requires user-accepted validation.
                                     Case Else
-                                        ftpServerValidation = FolderPair.FTPServerValidationType.UserAccepted
+                                        ftpServerValidation = FolderPair.FTPServerValidationType.Callback
                                 End Select
                             End If
 
