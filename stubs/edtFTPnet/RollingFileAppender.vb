@@ -12,6 +12,7 @@ Namespace Util.Debug
             _FileName = FileName
             _MaxFileSize = MaxFileSize
             _MaxBackups = MaxBackups
+            File.AppendAllText(_FileName, "")
         End Sub
 
         Friend Sub Log(Line As String)
