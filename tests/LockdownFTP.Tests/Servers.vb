@@ -41,10 +41,10 @@ Friend Module Servers
 
     ''' <summary>
     ''' Writes a config file for "FTP", "FTPS", "FTPSImplicit" or "SFTP" with these pairs and
-    ''' returns it, with its path.
+    ''' returns it, with its path, a new one unless a path is given.
     ''' </summary>
     Public Function NewConfig(Protocol As String, ByRef ConfigPath As String, ParamArray Pairs() As FolderPair) As Config
-        ConfigPath = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
+        ConfigPath = If(ConfigPath, Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml"))
         Dim Result As New Config(ConfigPath) With {
             .FTPAddress = Address,
             .FTPLogin = Login,

@@ -6,6 +6,7 @@ Imports Xunit
 ''' <summary>
 ''' The service's timer tick, which reads Config.xml from the current folder as OnStart leaves it.
 ''' </summary>
+<Collection("Current folder")>
 Public Class ServiceTests
     Private Shared Sub Tick(Settings As Config, ConfigPath As String)
         Settings.FTPInterval = "60"
