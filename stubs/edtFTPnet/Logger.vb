@@ -6,7 +6,7 @@ Namespace Util.Debug
         Private ReadOnly _Name As String
 
         Public Shared Property ShowTimestamp As Boolean
-        Public Shared Property CurrentLevel As Level = Level.INFO
+        Public Shared Property CurrentLevel As Level
 
         Private Sub New(Name As String)
             _Name = Name
@@ -29,16 +29,7 @@ Namespace Util.Debug
         End Sub
 
         Public Sub Info(Message As String)
-            Write(Level.INFO, Message)
-        End Sub
-
-        ''' <summary>
-        ''' Writes only a message whose level is at or above CurrentLevel.
-        ''' </summary>
-        Private Sub Write(MessageLevel As Level, Message As String)
-            If MessageLevel.Rank < CurrentLevel.Rank Then Return
-
-            Dim Line As String = $"{MessageLevel} [{_Name}] {Message}"
+            Dim Line As String = $"{Level.INFO} [{_Name}] {Message}"
             If ShowTimestamp Then Line = $"{DateTime.Now:yyyy-MM-dd HH:mm:ss.fff} {Line}"
 
             SyncLock _Appenders
@@ -50,14 +41,12 @@ Namespace Util.Debug
     End Class
 
     Public Class Level
-        Public Shared ReadOnly INFO As New Level("INFO", 2)
+        Public Shared ReadOnly INFO As New Level("INFO")
 
         Private ReadOnly _Name As String
-        Friend ReadOnly Rank As Integer
 
-        Private Sub New(Name As String, Rank As Integer)
+        Private Sub New(Name As String)
             _Name = Name
-            Me.Rank = Rank
         End Sub
 
         Public Overrides Function ToString() As String

@@ -14,12 +14,10 @@ Public Class ServiceTests
         Dim Folder As String = NewLocalFolder()
         File.Copy(ConfigPath, Path.Combine(Folder, "Config.xml"))
 
-        SyncLock GetType(ServiceTests)
-            Directory.SetCurrentDirectory(Folder)
-            Using Service As New Global.LockdownFTP.LockdownFTP()
-                GetType(Global.LockdownFTP.LockdownFTP).GetMethod("_Timer_Elapsed", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Service, {Nothing, Nothing})
-            End Using
-        End SyncLock
+        Directory.SetCurrentDirectory(Folder)
+        Using Service As New Global.LockdownFTP.LockdownFTP()
+            GetType(Global.LockdownFTP.LockdownFTP).GetMethod("_Timer_Elapsed", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Service, {Nothing, Nothing})
+        End Using
     End Sub
 
     <Fact>

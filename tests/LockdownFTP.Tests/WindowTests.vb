@@ -23,7 +23,6 @@ Public Class WindowTests
     ''' Writes Config.xml for the loopback vsftpd with these pairs, and returns it.
     ''' </summary>
     Private Function NewConfigXml(ParamArray Pairs() As FolderPair) As Config
-        File.Delete(ConfigPath)
         Dim Result As Config = NewConfig("FTP", ConfigPath, Pairs)
         Result.FTPInterval = "5"
         Result.FTPMode = "Passive"
