@@ -92,10 +92,10 @@ Public Class Config
                 ' This expects the numeric text written by SaveFolderPairs. A member name or an
                 ' empty value will not convert.
                 FolderPair.SyncMethod = CType(LocalNode.Elements("SyncMethod").Value, FolderPair.SyncMethods)
-                If LocalNode.Elements("FileFilter") IsNot Nothing Then
+                If LocalNode.Elements("FileFilter").Any Then
                     FolderPair.FileFilter = LocalNode.Elements("FileFilter").Value
                 End If
-                If LocalNode.Elements("FileAgeForUpload") Is Nothing Then
+                If Not LocalNode.Elements("FileAgeForUpload").Any Then
                     FolderPair.FileAgeForUpload = "0"
                 Else
                     FolderPair.FileAgeForUpload = LocalNode.Elements("FileAgeForUpload").Value

@@ -18,7 +18,7 @@ Public Class Encryption
             cs.FlushFinalBlock()
             Encrypt = Convert.ToBase64String(ms.ToArray)
         Catch ex As Exception
-            Encrypt = ex.Message
+            Throw
         End Try
     End Function
 
@@ -42,7 +42,7 @@ Public Class Encryption
             Decrypt = encoding.GetString(ms.ToArray)
 
         Catch ex As Exception
-            Decrypt = ex.Message
+            Decrypt = String.Empty
         End Try
     End Function
 End Class

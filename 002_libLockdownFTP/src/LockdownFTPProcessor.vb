@@ -40,6 +40,7 @@ Public Class LockdownFTPProcessor
 
                 For Each FolderPair As FolderPair In FolderPairList
                     Try
+                        FTPClient.ChangeWorkingDirectory(sStartingWorkingDirectory)
                         If FolderPair.RemoteFolder.ToLower <> FTPClient.WorkingDirectory.ToLower Then
                             FTPClient.ChangeWorkingDirectory(FolderPair.RemoteFolder)
                         End If

@@ -31,8 +31,7 @@ Public Class Log4NetLogger
             Select Case logLevel
                 Case LogLevel.Critical
                     _Log.Fatal(message)
-                Case LogLevel.Debug
-                Case LogLevel.Trace
+                Case LogLevel.Debug, LogLevel.Trace
                     _Log.Debug(message)
                 Case LogLevel.Information
                     _Log.Info(message)

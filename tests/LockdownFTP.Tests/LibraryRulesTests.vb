@@ -1,4 +1,5 @@
 Imports System.IO
+Imports Microsoft.Extensions.Logging
 Imports libLockdownFTP
 Imports Xunit
 
@@ -41,6 +42,10 @@ Public Class ConfigTests
 
         Assert.DoesNotContain("S3cret-Pass", File.ReadAllText(ConfigPath))
         Assert.Equal("S3cret-Pass", New Config(ConfigPath).FTPPassword)
+
+        ' A stored value that is no ciphertext gives no password, not the error's text.
+        File.WriteAllText(ConfigPath, "<Config><FTPPassword>plain</FTPPassword></Config>")
+        Assert.Equal("", New Config(ConfigPath).FTPPassword)
     End Sub
 
     <Fact>
@@ -107,6 +112,21 @@ Public Class FolderPairTests
         Using Stream As New FileStream(Local.FullName, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
             Assert.False(New FolderPair().ValidateFileToUpload(Local))
         End Using
+    End Sub
+End Class
+
+Public Class Log4NetLoggerTests
+    <Fact>
+    Public Sub DebugMessagesAreWrittenWhenTheLevelAllowsThem()
+        Dim ConfigPath As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")
+        File.WriteAllText(ConfigPath, "<log4net><appender name=""Memory"" type=""log4net.Appender.MemoryAppender"" />" &
+            "<logger name=""DebugCheck""><level value=""DEBUG"" /><appender-ref ref=""Memory"" /></logger></log4net>")
+
+        Call New Log4NetLogger("DebugCheck", ConfigPath, False).LogDebug("debug line")
+        File.Delete(ConfigPath)
+
+        Dim Logger = CType(log4net.LogManager.GetLogger(Reflection.Assembly.GetEntryAssembly(), "DebugCheck").Logger, log4net.Repository.Hierarchy.Logger)
+        Assert.Equal({"debug line "}, CType(Logger.GetAppender("Memory"), log4net.Appender.MemoryAppender).GetEvents().Select(Function(E) E.RenderedMessage))
     End Sub
 End Class
 

@@ -127,6 +127,17 @@ Public Class ProcessorTests
     End Sub
 
     <Fact>
+    Public Sub EachRelativeRemoteFolderIsFoundFromTheLoginFolder()
+        Dim First As String = NewRemoteFolder("a.txt"), Second As String = NewRemoteFolder("b.txt")
+        Dim Local As String = NewLocalFolder()
+
+        Sync("FTP", NewPair(Local, Path.GetFileName(First), FolderPair.SyncMethods.Download, FolderPair.FileDisposalTypes.Delete),
+                    NewPair(Local, Path.GetFileName(Second), FolderPair.SyncMethods.Download, FolderPair.FileDisposalTypes.Delete))
+
+        Assert.Equal({"a.txt", "b.txt"}, Directory.GetFiles(Local).Select(AddressOf Path.GetFileName).OrderBy(Function(N) N))
+    End Sub
+
+    <Fact>
     Public Sub ActiveModeTransfersOverFTPS()
         Dim Remote As String = NewRemoteFolder("a.txt")
         Dim Local As String = NewLocalFolder()
