@@ -41,7 +41,7 @@ Public Class LockdownFTP
             _Logger = Logger.GetLogger(GetType(FolderPair))
 
         Catch ex As Exception
-
+            EventLog.WriteEntry("LockdownFTP", "Error opening the log: " & ex.ToString, EventLogEntryType.Error)
         End Try
 
         _Timer.Start()
