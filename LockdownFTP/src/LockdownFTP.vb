@@ -76,9 +76,7 @@ Public Class LockdownFTP
                     ' failed above, the previously loaded configuration is still used.
                     _Timer.Interval = (_Config.FTPInterval * 60 * 1000)
 
-                    Dim FolderPairs As New List(Of libLockdownFTP.FolderPair)
-
-                    FolderPairs = _Config.GetFolderPairs()
+                    Dim FolderPairs As List(Of libLockdownFTP.FolderPair) = _Config.GetFolderPairs()
 
                     For Each fp In FolderPairs
                         ' Each pair has its own handler so one failing pair does not stop the

@@ -7,19 +7,15 @@ Public Class Encryption
         Dim byKey() As Byte = {}
         Dim IV() As Byte = {&H12, &H34, &H56, &H78, &H90, &HAB, &HCD, &HEF}
 
-        Try
-            byKey = System.Text.Encoding.UTF8.GetBytes(Left(strEncrKey, 8))
+        byKey = System.Text.Encoding.UTF8.GetBytes(Left(strEncrKey, 8))
 
-            Dim inputBytes() As Byte = Encoding.UTF8.GetBytes(strText)
-            Dim des As New DESCryptoServiceProvider
-            Dim ms As New MemoryStream
-            Dim cs As New CryptoStream(ms, des.CreateEncryptor(byKey, IV), CryptoStreamMode.Write)
-            cs.Write(inputBytes, 0, inputBytes.Length)
-            cs.FlushFinalBlock()
-            Encrypt = Convert.ToBase64String(ms.ToArray)
-        Catch ex As Exception
-            Throw
-        End Try
+        Dim inputBytes() As Byte = Encoding.UTF8.GetBytes(strText)
+        Dim des As New DESCryptoServiceProvider
+        Dim ms As New MemoryStream
+        Dim cs As New CryptoStream(ms, des.CreateEncryptor(byKey, IV), CryptoStreamMode.Write)
+        cs.Write(inputBytes, 0, inputBytes.Length)
+        cs.FlushFinalBlock()
+        Encrypt = Convert.ToBase64String(ms.ToArray)
     End Function
 
     Public Shared Function Decrypt(ByVal strText As String, ByVal sDecrKey As String) As String

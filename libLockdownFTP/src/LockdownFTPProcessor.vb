@@ -13,23 +13,17 @@ Public Class LockdownFTPProcessor
     Private Log As ILog
 
     Public Sub New(ConfigurationFilePath As String)
-        Try
-            Log = LogManager.GetLogger(Me.GetType())
+        Log = LogManager.GetLogger(Me.GetType())
 
-            If Not File.Exists(ConfigurationFilePath) Then
-                Throw New System.IO.FileNotFoundException("Could not find configuration file", ConfigurationFilePath)
-            End If
+        If Not File.Exists(ConfigurationFilePath) Then
+            Throw New System.IO.FileNotFoundException("Could not find configuration file", ConfigurationFilePath)
+        End If
 
-            _Config = New Config(ConfigurationFilePath)
-        Catch ex As Exception
-            Throw
-        End Try
+        _Config = New Config(ConfigurationFilePath)
     End Sub
 
     Public Sub Start()
-        Dim FolderPairList As New List(Of FolderPair)
-
-        FolderPairList = _Config.GetFolderPairs
+        Dim FolderPairList As List(Of FolderPair) = _Config.GetFolderPairs
 
         If FolderPairList.Count <> 0 Then
             Dim FTPClient As IFTPClient = _Config.GetFTPClient
