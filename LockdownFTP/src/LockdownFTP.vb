@@ -93,12 +93,7 @@ Public Class LockdownFTP
                                     ftpMode = FolderPair.FTPModes.Active
                                 Else
                                     ' Any value other than "Active" selects passive mode.
-                                    If _Config.FTPMode = "Passive" Then
-                                        ftpMode = FolderPair.FTPModes.Passive
-                                    Else
-                                        ftpMode = FolderPair.FTPModes.Passive
-                                    End If
-
+                                    ftpMode = FolderPair.FTPModes.Passive
                                 End If
 
                                 ' If several flags are set, explicit FTPS wins, then implicit

@@ -223,7 +223,7 @@ Public Class Form1
     ''' not used and Nothing may be passed.
     ''' </summary>
     Private Sub chkTLS_CheckedChanged(sender As Object, e As EventArgs)
-        Me.TLSVersions = 0
+        Me.TLSVersions = Config.SupportedTLSVersions.None
         If chkTLS10.Checked Then
             Me.TLSVersions = Me.TLSVersions Or Config.SupportedTLSVersions.TLSv1_0
         End If

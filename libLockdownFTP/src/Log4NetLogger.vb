@@ -64,11 +64,7 @@ Public Class Log4NetLogger
     End Function
 
     Private Function AllowDiagnostics() As Boolean
-        If _SkipDiagnosticLog = False Then
-            Return True
-        Else
-            Return Not _SkipDiagnosticLog
-        End If
+        Return Not _SkipDiagnosticLog
     End Function
 
     Public Function BeginScope(Of TState)(state As TState) As IDisposable Implements ILogger.BeginScope
